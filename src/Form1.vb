@@ -56,11 +56,11 @@ Public Class Form1
             pxlbl.Text = "Pixels: " & pixels.ToString
             hlbl.Text = "Height: " & bmp.Height.ToString
             Wlbl.Text = "Width: " & bmp.Width.ToString
-            xposlbl.Text = "X-position: " & (PictureBox2.Bounds.Left - PictureBox1.Bounds.Left).ToString
-            yposlbl.Text = "Y-position: " & (PictureBox2.Bounds.Top - PictureBox1.Bounds.Top).ToString
             ' Set control locations to initial values.
             PictureBox2.Left = PictureBox1.Left
             PictureBox2.Top = PictureBox1.Top
+            xposlbl.Text = "X-position: " & (PictureBox2.Bounds.Left - PictureBox1.Bounds.Left).ToString
+            yposlbl.Text = "Y-position: " & (PictureBox2.Bounds.Top - PictureBox1.Bounds.Top).ToString
             ' Puts the sliders back to match the top-left placement set above.
             TBy.Value = 240
             TBx.Value = 0
