@@ -51,6 +51,7 @@ Public Class Form1
         'load image
         Dim pixels, last_x, last_y As Integer
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
+            If bmp IsNot Nothing Then bmp.Dispose()
             bmp = Bitmap.FromFile(OpenFileDialog1.FileName)
             pixels = bmp.Width * bmp.Height
             pxlbl.Text = "Pixels: " & pixels.ToString
@@ -66,10 +67,11 @@ Public Class Form1
             TBx.Value = 0
             ' maxpixels limits the page count to about 31500 / 64 = 493, so send_array(i + 1)
             ' stays within its 501 rows.
-            If bmp.Height < 240 And bmp.Width < 320 And pixels < maxpixels Then
+            If bmp.Height <= 240 And bmp.Width <= 320 And pixels < maxpixels Then
                 PictureBox2.Height = bmp.Height
                 PictureBox2.Width = bmp.Width
-                PictureBox2.BackgroundImage = bmp
+                ' The preview paints a copy, as the send thread reads bmp itself.
+                PictureBox2.BackgroundImage = New Bitmap(bmp)
                 image_loaded = True
             Else
                 image_loaded = False
@@ -106,17 +108,17 @@ Public Class Form1
     'button SEND
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         If image_loaded = True Then
-            abort = False 'allow continuing
-            ' One progress step per full 64-pixel page, matching SetPGB(i) in send.
-            pgb1.Maximum = PictureBox2.Height * PictureBox2.Width / 64
-            Button1.Enabled = False
-            Button2.Enabled = False
-            Button3.Enabled = False
-            Button4.Enabled = False
-            Button5.Enabled = False
-            Button6.Enabled = True
-
             If ListBox1.SelectedIndex > -1 Then
+                abort = False 'allow continuing
+                ' One progress step per full 64-pixel page, matching SetPGB(i) in send.
+                pgb1.Maximum = PictureBox2.Height * PictureBox2.Width / 64
+                Button1.Enabled = False
+                Button2.Enabled = False
+                Button3.Enabled = False
+                Button4.Enabled = False
+                Button5.Enabled = False
+                Button6.Enabled = True
+
                 destination = ListBox1.SelectedItem.ToString
 
                 ' A fresh worker is made for each send. Assigning it to the WithEvents field hooks
@@ -174,7 +176,11 @@ Public Class Form1
         Button4.Enabled = True
         Button5.Enabled = True
         Button6.Enabled = False
-        pgb1.Value = pgb1.Maximum
+        If e.Error Is Nothing Then
+            pgb1.Value = pgb1.Maximum
+        Else
+            MsgBox(e.Error.Message)
+        End If
     End Sub
 
 #End Region
@@ -257,7 +263,7 @@ Public Class Form1
         'send remaining data
         If j > 0 Then
             ' Sends the pixels left over after the last full page.
-            convert_bytes = Snd_Convert.Convert(send_array(i + 1), (j + 1) * 2, False)
+            convert_bytes = Snd_Convert.Convert(send_array(i + 1), (j * 2) - 1, False)
             R2_connection.SendBin(convert_bytes, destination, "IMG" & (i + 1).ToString)
             j = 0
             i += 1

@@ -28,6 +28,7 @@ Public Class socket_connection
         Try
             If My.Computer.Network.Ping(address, 1000) = False Then
                 MsgBox("CONNECTION FAILED")
+                socketclient.Close()
                 Return (False)
             End If
             ' Blocks the caller until connected or thrown.
@@ -49,6 +50,7 @@ Public Class socket_connection
             Return (True)
 
         Catch ex As Exception
+            socketclient.Close()
             Return (False)
         End Try
     End Function
@@ -122,7 +124,7 @@ Public Class socket_connection
     End Sub
 
     Shared Function StrToByteArray(ByVal str As String) As Byte()
-        Dim encoding As New System.Text.UTF8Encoding()
+        Dim encoding As New System.Text.ASCIIEncoding()
         Return encoding.GetBytes(str)
     End Function
 
@@ -337,13 +339,14 @@ Public Class UserConnection
             'Called to end reading, gets how many bytes gathered from the stream.
             SyncLock client.GetStream
                 ' Each read is passed on as one piece whatever the frame boundaries. When the peer
-                ' closes, 0 bytes makes the count -1, which throws; the empty Catch then ends
-                ' reading since BeginRead is not reached. Bytes above 7F decode as '?'.
+                ' closes, 0 bytes ends reading since BeginRead is not reached. Bytes above 7F
+                ' decode as '?'.
                 BytesRead = client.GetStream.EndRead(ar)
             End SyncLock
+            If BytesRead = 0 Then Exit Sub
 
             'Data is read in ByteArray into ReadBuffer from: ReadBuffer(0) to ReadBuffer(EndRead - 1), Convert Byte-to-ASCII and store as String.
-            data = System.Text.Encoding.ASCII.GetString(readBuffer, 0, BytesRead - 1)
+            data = System.Text.Encoding.ASCII.GetString(readBuffer, 0, BytesRead)
 
             'Send this array of data to the Delegate which handles it.
             RaiseEvent LineReceived(Me, data)

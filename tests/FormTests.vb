@@ -21,7 +21,7 @@ Public Class FormTests
         GetType(Form1).GetField("bmp", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, picture)
         GetType(Form1).GetField("image_loaded", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, True)
         form.PictureBox2.Size = picture.Size
-        form.PictureBox2.BackgroundImage = picture
+        form.PictureBox2.BackgroundImage = New Bitmap(picture)
         form.PictureBox1.BackColor = Color.Red
         Slide(form.TBx, 8)
         Slide(form.TBy, 230)

@@ -73,8 +73,12 @@ Public Class ProtocolTests
                 r2.Write("#|web|" & id & "|OW|0|0000|" & vbCrLf)
                 Thread.Sleep(200)
             Next
-            R2Peer.WaitFor(Function() Form1.GARVABEX_array(1) IsNot Nothing)
-            Assert.Equal({"0A1B2C3D", "5E6F7A8B", Nothing}, Form1.GARVABEX_array.Take(3))
+            ' A frame may come in two reads; no byte of either is lost.
+            r2.Write("#|web|9C8D7E6F|OW")
+            Thread.Sleep(200)
+            r2.Write("|0|0000|" & vbCrLf)
+            R2Peer.WaitFor(Function() Form1.GARVABEX_array(2) IsNot Nothing)
+            Assert.Equal({"0A1B2C3D", "5E6F7A8B", "9C8D7E6F", Nothing}, Form1.GARVABEX_array.Take(4))
 
             r2.Write("#|web|0A1B2C3D|IMG510|2^x^5|0000|" & vbCrLf)
             R2Peer.WaitFor(Function() r2.Frames().Count = 2)
