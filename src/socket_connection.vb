@@ -23,7 +23,6 @@ Public Class socket_connection
         'This sub acts as a client, connecting to the specified Server.
         '
         socketclient = New TcpClient
-        Dim iLoop As Integer = 0
 
         Try
             If My.Computer.Network.Ping(address, 1000) = False Then
@@ -45,7 +44,6 @@ Public Class socket_connection
             AddHandler connection.LineReceived, AddressOf OnLineReceived
 
             'async receive the data, new line, so the program is not stuck waiting for data.
-            iLoop = 1
 
             Return (True)
 
@@ -133,16 +131,15 @@ Public Class socket_connection
     ''' Frames may arrive split across reads. Text before '#' is dropped, a frame runs from '#' to
     ''' CR, and two buffers alternate as frames end.
     ''' </summary>
-    Private Sub OnLineReceived(ByVal sender As UserConnection, ByVal dat As String)
+    Private Sub OnLineReceived(ByVal sender As UserConnection, ByVal data As String)
         'Add the line passed in by client to the buffer
-        Dim data As String = dat
         Dim stri() As String
         Dim EOL_received As Boolean
         Dim send_array(256) As Byte
         EOL_received = False
         While data.Length > 0
             If start_received = False Then
-                If CStr(data(0)) = "#" Then
+                If data(0) = "#" Then
                     start_received = True
                     If rcvbuffpointer = 1 Then
                         rcvbuf1 = rcvbuf1 & data(0)
