@@ -169,7 +169,7 @@ Public Class Form1
 
 
     'function called when finished
-    Private Sub backgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles thrd.RunWorkerCompleted
+    Private Sub thrd_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles thrd.RunWorkerCompleted
         Button1.Enabled = True
         Button2.Enabled = True
         Button3.Enabled = True
@@ -189,7 +189,7 @@ Public Class Form1
     ' transmission thread actual send function
     Private Sub send(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles thrd.DoWork
         Dim i, j As Integer
-        Dim k, m, n As Byte
+        Dim green, red, blue As Byte
         Dim r As Integer
         Dim convert_bytes() As Byte
         Dim output_string As String
@@ -208,12 +208,12 @@ Public Class Form1
         'send screen size and position command (image)
         color = PictureBox1.BackColor
         ' Keeps 5 bits of red, 6 of green and 5 of blue.
-        m = color.R >> 3
-        k = color.G >> 2
-        n = color.B >> 3
+        red = color.R >> 3
+        green = color.G >> 2
+        blue = color.B >> 3
         ' Packs red, green and blue as 5-6-5 bits. White gives 31 + 63*32 + 31*2048 = 65535, sent
         ' as "ffff". The loop below pads to four hex digits, so black is "0000".
-        output_int = n + (k * 32) + (m * 32 * 64)
+        output_int = blue + (green * 32) + (red * 32 * 64)
         output_string = Hex(output_int).ToLower
         ' fill with 0's
         Do While (output_string.Length < 4)
@@ -231,18 +231,18 @@ Public Class Form1
                     Exit Sub
                 End If
                 color = bmp.GetPixel(c, r)
-                m = color.R >> 3
-                k = color.G >> 2
-                n = color.B >> 3
+                red = color.R >> 3
+                green = color.G >> 2
+                blue = color.B >> 3
                 'convert rgb565 & fill the array sendbytes
-                output_int = n + (k * 32) + (m * 32 * 64)
+                output_int = blue + (green * 32) + (red * 32 * 64)
 
-                ' High byte first: five red bits, then the top three green bits. With m = 31 and k
-                ' = 63 this is 248 + 7 = 255.
-                send_array(i + 1)(j * 2) = (m << 3) + (k >> 3)
-                ' Low byte: the low three green bits, then five blue bits. k is a Byte, so k << 5
-                ' drops its upper bits, and 224 + 31 still fits in a Byte.
-                send_array(i + 1)((j * 2) + 1) = ((k << 5) + n)
+                ' High byte first: five red bits, then the top three green bits. With red = 31 and
+                ' green = 63 this is 248 + 7 = 255.
+                send_array(i + 1)(j * 2) = (red << 3) + (green >> 3)
+                ' Low byte: the low three green bits, then five blue bits. green is a Byte, so
+                ' green << 5 drops its upper bits, and 224 + 31 still fits in a Byte.
+                send_array(i + 1)((j * 2) + 1) = ((green << 5) + blue)
                 ' A page is 64 pixels (128 bytes) taken in row order, so one page can span image
                 ' rows. Pages are tagged IMG1, IMG2, ..., while IMG0 carries the header, IMG510
                 ' the display command and IMG511 the abort.

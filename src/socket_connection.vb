@@ -135,7 +135,7 @@ Public Class socket_connection
         'Add the line passed in by client to the buffer
         Dim stri() As String
         Dim EOL_received As Boolean
-        Dim send_array(256) As Byte
+        Dim convert_bytes(256) As Byte
         EOL_received = False
         While data.Length > 0
             If start_received = False Then
@@ -230,9 +230,9 @@ Public Class socket_connection
                         ' Entries that are not numbers or fall outside Form1.send_array are
                         ' skipped.
                         If Integer.TryParse(stri1(loopvar), chunk) AndAlso chunk >= 0 AndAlso chunk < Form1.send_array.Length Then
-                            send_array = Snd_Convert.Convert(Form1.send_array(chunk), 128, False)
+                            convert_bytes = Snd_Convert.Convert(Form1.send_array(chunk), 128, False)
                             ' The command reuses the received text, so "07" goes out as "IMG07".
-                            SendBin(send_array, Form1.destination, "IMG" & stri1(loopvar))
+                            SendBin(convert_bytes, Form1.destination, "IMG" & stri1(loopvar))
                             System.Threading.Thread.Sleep(220)
                         End If
                     Next
@@ -269,7 +269,7 @@ Public Class UserConnection
 
     End Sub
 
-    Public Function SendpolicydataData(ByVal Data As String) As Integer
+    Public Function SendPolicyData(ByVal Data As String) As Integer
         'Function to send a line of data to the client connected.
 
         Dim Writer As IO.StreamWriter

@@ -95,7 +95,7 @@ Public Class ProtocolTests
             r2.Accept()
             Dim connection As New UserConnection(client)
             Assert.Equal(1, connection.SendData("hello"))
-            Assert.Equal(1, connection.SendpolicydataData("ignored"))
+            Assert.Equal(1, connection.SendPolicyData("ignored"))
             Dim policy As String = "<cross-domain-policy><allow-access-from domain=""*"" to-ports=""*"" /></cross-domain-policy>"
             R2Peer.WaitFor(Function() r2.Received().EndsWith(ChrW(0)) AndAlso r2.Received().Length > 7)
             Assert.Equal("hello" & ChrW(0) & policy & ChrW(0), r2.Received())
