@@ -36,9 +36,8 @@ Public Class Form1
 
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim j, i As Integer
+        Dim i As Integer
         'Allocate memory for image array
-        j = 0
         ' Rows 0 to 500, each of 257 bytes; a page uses only the first 128.
         For i = 0 To 500
             ReDim send_array(i)(256)
@@ -201,7 +200,6 @@ Public Class Form1
         'Reset flag that R2 sends resend_request
         resend_received = False
 
-        ReDim convert_bytes(256)
         i = 0
         j = 0
 

@@ -135,7 +135,7 @@ Public Class socket_connection
         'Add the line passed in by client to the buffer
         Dim stri() As String
         Dim EOL_received As Boolean
-        Dim convert_bytes(256) As Byte
+        Dim convert_bytes() As Byte
         EOL_received = False
         While data.Length > 0
             If start_received = False Then
